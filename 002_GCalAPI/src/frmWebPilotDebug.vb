@@ -1,0 +1,6 @@
+''' <summary>
+''' No members here; size and title come from the designer partial file.
+''' </summary>
+Public Class frmWebPilotDebug
+
+End Class
