@@ -82,6 +82,16 @@ Public Class Timeout
         End Get
     End Property
 
+    ''' <summary>
+    ''' Milliseconds until the deadline, 0 once it has passed, and -1 for a timeout that never ends.
+    ''' </summary>
+    Public ReadOnly Property MillisecondsLeft() As Integer
+        Get
+            If IsInfinite Then Return -1
+            Return Math.Max(0, CInt((_deadline - Now).TotalMilliseconds))
+        End Get
+    End Property
+
     Public ReadOnly Property IsInfinite() As Boolean
         Get
             Return _timeout_ms < 0

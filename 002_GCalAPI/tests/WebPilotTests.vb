@@ -38,6 +38,21 @@ Public Class WebPilotTests
     End Sub
 
     <Fact>
+    Public Sub WaitsHandTheDoEventsCallbackTheMillisecondsLeft()
+        Dim wp As New WebPilot()
+        wp.DOMTimeoutMilliseconds = 1000
+        Dim left As New List(Of Integer)
+        Settings.DoEventsCallback = Sub(ms) left.Add(ms)
+        Try
+            wp.WaitForTrue(Function() left.Count = 3)
+        Finally
+            Settings.DoEventsCallback = Nothing
+        End Try
+        Assert.Equal(3, left.Count)
+        Assert.All(left, Sub(ms) Assert.InRange(ms, 0, 1000))
+    End Sub
+
+    <Fact>
     Public Sub URLEscapeEncodesForAQueryString()
         Assert.Equal("my+cal%26co", WebPilot.URLEscape("my cal&co"))
     End Sub

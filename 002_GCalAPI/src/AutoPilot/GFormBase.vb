@@ -69,7 +69,7 @@ Public MustInherit Class GFormBase
 
 
     Public Sub SignOut()
-        wp.Navigate("http://www.google.com/calendar/logout", StartTimeout("Logging out"))
+        wp.Navigate("http://www.google.com/calendar/logout", Settings.Timeout)
     End Sub
 
 End Class

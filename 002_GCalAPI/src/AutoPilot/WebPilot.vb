@@ -2,8 +2,9 @@ Imports System.Web
 
 Namespace AutoPilot
   ''' <summary>
-  ''' Wraps a WinForms WebBrowser. Every wait is a loop that pumps Application.DoEvents so the
-  ''' browser can progress, so calls must run on the thread that owns the control.
+  ''' Wraps a WinForms WebBrowser. Every wait is a loop that pumps Utils.DoEvents (Application.DoEvents
+  ''' unless Settings.DoEventsCallback is set) so the browser can progress, so calls must run on
+  ''' the thread that owns the control.
   ''' </summary>
   Public Class WebPilot
     Public WebBrowser As WebBrowser
@@ -104,10 +105,10 @@ Namespace AutoPilot
     End Sub
 
     Public Sub WaitForPageLoaded(ByVal timeoutMilliseconds As Integer)
-      Dim lTimer As Timeout = startDOMTimeout("Waiting for page to load")
+      Dim lTimer As New Timeout("Waiting for page to load", timeoutMilliseconds)
       Do Until WebBrowser.ReadyState = WebBrowserReadyState.Complete
         lTimer.Check()
-        Application.DoEvents()
+        Utils.DoEvents(lTimer.MillisecondsLeft)
       Loop
 
     End Sub
@@ -131,7 +132,7 @@ Namespace AutoPilot
       Dim lTimer As Timeout = startDOMTimeout("Waiting for document to become available")
       Do Until DocumentReady()
         lTimer.Check()
-        Application.DoEvents()
+        Utils.DoEvents(lTimer.MillisecondsLeft)
       Loop
     End Sub
 
@@ -183,7 +184,7 @@ Namespace AutoPilot
           End If
         Next
         lTimer.Check()
-        Application.DoEvents()
+        Utils.DoEvents(lTimer.MillisecondsLeft)
       Loop
 
       Return lRet
@@ -203,7 +204,7 @@ Namespace AutoPilot
         ' first element.
         If Not el Is Nothing AndAlso el.length > 0 Then Exit Do
         lTimer.Check()
-        Application.DoEvents()
+        Utils.DoEvents(lTimer.MillisecondsLeft)
       Loop
       Return el
     End Function
@@ -216,7 +217,7 @@ Namespace AutoPilot
       ' satisfies this, and the loop runs until the timeout.
       Do Until LCase(element.style.visibility) = "visible"
         lTimer.Check()
-        Application.DoEvents()
+        Utils.DoEvents(lTimer.MillisecondsLeft)
       Loop
     End Sub
 
@@ -243,7 +244,7 @@ Namespace AutoPilot
       ' Exact, case-sensitive match, whitespace included.
       Do Until lEl.innerText = innerText
         lTimer.Check()
-        Application.DoEvents()
+        Utils.DoEvents(lTimer.MillisecondsLeft)
       Loop
       Return lEl
     End Function
@@ -445,7 +446,7 @@ Namespace AutoPilot
         lElement = FindElementByTagAndValue(tagName, value, True)
         If Not lElement Is Nothing Then Exit Do
         lTimer.Check()
-        Application.DoEvents()
+        Utils.DoEvents(lTimer.MillisecondsLeft)
       Loop
       Return lElement
     End Function
@@ -504,7 +505,7 @@ Namespace AutoPilot
           attributeValue, ignoreValueCase)
         If Not lElement Is Nothing Then Exit Do
         lTimer.Check()
-        Application.DoEvents()
+        Utils.DoEvents(lTimer.MillisecondsLeft)
       Loop
       Return lElement
     End Function
@@ -524,7 +525,7 @@ Namespace AutoPilot
       ' Uses UTC so a clock change for daylight saving does not stretch or cut the wait. With 2000
       ' it pumps messages for two seconds. There is no timeout.
       Do While Now.ToUniversalTime < lTime.AddMilliseconds(milliseconds)
-        Application.DoEvents()
+        Utils.DoEvents(Math.Max(0, (lTime.AddMilliseconds(milliseconds) - Now.ToUniversalTime).TotalMilliseconds))
       Loop
     End Sub
     Public Delegate Function BooleanCallback() As Boolean
@@ -536,7 +537,7 @@ Namespace AutoPilot
       ' Exceptions from the callback pass straight out.
       Do Until callback.Invoke()
         lTimer.Check()
-        Application.DoEvents()
+        Utils.DoEvents(lTimer.MillisecondsLeft)
       Loop
     End Sub
 
