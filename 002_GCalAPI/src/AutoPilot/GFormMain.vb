@@ -66,7 +66,7 @@ Namespace AutoPilot
         End Sub
 
         Public Sub ShowCalendarDetailByName(ByVal domId As String)
-
+            ShowCalendarDetail(ExtractCalendarIDs()(domId))
         End Sub
         ''' <summary>
         ''' Gives the DOM time to be completely created.  This isn't

@@ -443,7 +443,7 @@ Namespace AutoPilot
       Dim lTimer As Timeout
       lTimer = startDOMTimeout("Waiting for tag '" & tagName & "' with value  '" & value & "'")
       Do
-        lElement = FindElementByTagAndValue(tagName, value, True)
+        lElement = FindElementByTagAndValue(tagName, value, ignoreValueCase)
         If Not lElement Is Nothing Then Exit Do
         lTimer.Check()
         Utils.DoEvents(lTimer.MillisecondsLeft)
