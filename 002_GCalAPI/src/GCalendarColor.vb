@@ -14,7 +14,7 @@ Public Class GCalendarColor
     ''' </summary>
     Private Shared _validColors() As Integer = _
         {-1, _
-        RGB(201, 51, 51), RGB(221, 68, 119), RGB(153, 68, 153), RGB(102, 51, 204), _
+        RGB(204, 51, 51), RGB(221, 68, 119), RGB(153, 68, 153), RGB(102, 51, 204), _
         RGB(51, 102, 153), RGB(51, 102, 204), RGB(34, 170, 153), RGB(50, 146, 98), _
         RGB(16, 150, 24), RGB(102, 170, 0), RGB(170, 170, 17), RGB(214, 174, 0), _
         RGB(238, 136, 0), RGB(221, 85, 17), RGB(168, 112, 112), RGB(140, 109, 140), _
@@ -67,7 +67,7 @@ Public Class GCalendarColor
 
 
     Public Function asRGB() As Integer
-        ' For example, index 1 returns the first table entry, RGB(201, 51, 51).
+        ' For example, index 1 returns the first table entry, RGB(204, 51, 51).
         Return _validColors(_colorIndex)
     End Function
 End Class

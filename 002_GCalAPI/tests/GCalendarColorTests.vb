@@ -2,9 +2,9 @@ Public Class GCalendarColorTests
 
     <Fact>
     Public Sub ConvertsBetweenPaletteIndexAndRGB()
-        Assert.Equal(2, GCalendarColor.ConvertRGB(221, 68, 119).ColorIndex)
+        Assert.Equal(1, GCalendarColor.ConvertRGB(204, 51, 51).ColorIndex)
+        Assert.Equal(RGB(204, 51, 51), New GCalendarColor(1).asRGB())
         Assert.Equal(21, GCalendarColor.ConvertColor(RGB(176, 139, 89)).ColorIndex)
-        Assert.Equal(RGB(102, 51, 204), New GCalendarColor(4).asRGB())
     End Sub
 
     <Fact>
