@@ -53,6 +53,23 @@ Public Class WebPilotTests
     End Sub
 
     <Fact>
+    Public Sub WaitForPageLoadedIsBoundByTheGivenTimeout()
+        Dim wp As New WebPilot()
+        Dim ex = Assert.Throws(Of TimeoutException)(Sub() wp.WaitForPageLoaded(50))
+        Assert.Equal("Waiting for page to load timed out after 0.05 second(s).", ex.Message)
+    End Sub
+
+    <Fact>
+    Public Sub ShowingTheDebugFormAgainKeepsTheBrowserUsable()
+        Dim wp As New WebPilot()
+        wp.ShowDebugForm()
+        wp.ShowDebugForm()
+        Assert.False(wp.WebBrowser.IsDisposed)
+        Assert.True(wp.WebBrowser.Parent.Visible)
+        wp.WebBrowser.FindForm().Close()
+    End Sub
+
+    <Fact>
     Public Sub URLEscapeEncodesForAQueryString()
         Assert.Equal("my+cal%26co", WebPilot.URLEscape("my cal&co"))
     End Sub

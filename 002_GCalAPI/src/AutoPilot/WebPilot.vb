@@ -64,9 +64,11 @@ Namespace AutoPilot
     Public Sub ShowDebugForm(Optional ByVal x As Integer = -1005, _
       Optional ByVal y As Integer = 115)
       ' The debug form is Shared, so one window serves all instances. The old one is closed only
-      ' if it is still visible.
-      If Not _debugForm Is Nothing AndAlso _debugForm.Visible Then _
+      ' if it is still visible, and its browser is taken out first, as closing disposes its controls.
+      If Not _debugForm Is Nothing AndAlso _debugForm.Visible Then
+        _debugForm.Controls.Clear()
         _debugForm.Close()
+      End If
       _debugForm = New frmWebPilotDebug
       ' A control has one parent, so this moves the browser out of any container it was in.
       _debugForm.Controls.Add(WebBrowser)
