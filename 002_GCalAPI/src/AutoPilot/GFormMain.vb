@@ -21,8 +21,8 @@ Namespace AutoPilot
         ''' </summary>
         Public Function ExtractCalendarIDs() As NameValueCollection
             ' Key is the trimmed label text and value is the 'for' attribute without its prefix,
-            ' so for="checkbox-abc" gives "abc". NameValueCollection merges duplicate names under
-            ' one key, and Get then returns their ids comma-joined.
+            ' so for="checkbox-abc" gives "abc". NameValueCollection would merge duplicate names
+            ' under one key, so a repeated name gets its id appended to keep each calendar apart.
             Dim lNamesAndIDs As New NameValueCollection
 
             Dim lLabel As mshtml.HTMLLabelElement
@@ -37,6 +37,7 @@ Namespace AutoPilot
                     lName = Trim(lLabel.innerText)
                     lID = lLabel.attributes("for").value
                     lID = lID.Replace("checkbox-", "")
+                    If Not lNamesAndIDs(lName) Is Nothing Then lName &= " (" & lID & ")"
                     lNamesAndIDs.Add(lName, lID)
                 End If
             Next
