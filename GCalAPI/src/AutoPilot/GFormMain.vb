@@ -66,8 +66,8 @@ Namespace AutoPilot
             wp.WaitForElementExists("cnInput", "overrideNameInput")
         End Sub
 
-        Public Sub ShowCalendarDetailByName(ByVal domId As String)
-            ShowCalendarDetail(ExtractCalendarIDs()(domId))
+        Public Sub ShowCalendarDetailByName(ByVal calendarName As String)
+            ShowCalendarDetail(ExtractCalendarIDs()(calendarName))
         End Sub
         ''' <summary>
         ''' Gives the DOM time to be completely created.  This isn't

@@ -326,9 +326,9 @@ Namespace AutoPilot
       Return lDD
     End Function
 
-    Public Sub SetListboxByValueWithEvents(ByVal element As mshtml.HTMLSelectElement, ByVal text As String)
+    Public Sub SetListboxByValueWithEvents(ByVal element As mshtml.HTMLSelectElement, ByVal value As String)
       element.FireEvent("onfocus")
-      SetListBoxByValue(element, text)
+      SetListBoxByValue(element, value)
       element.FireEvent("onchange")
       element.FireEvent("onblur")
     End Sub
