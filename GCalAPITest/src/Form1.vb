@@ -34,8 +34,7 @@ Public Class Form1
             If Not subscribedOnly Then
                 TextBox1.Text &= "Description: " & formEditCal.Description & vbCrLf
                 TextBox1.Text &= "Location: " & formEditCal.Location & vbCrLf
-                Dim gTZ As GTimeZone = formEditCal.Timezone
-                TextBox1.Text &= "Timezone: " & gTZ.Zone & vbCrLf
+                TextBox1.Text &= "Timezone: " & formEditCal.Timezone.Zone & vbCrLf
                 TextBox1.Text &= "Private iCal feed: " & formEditCal.PrivateICalFeed() & vbCrLf
                 TextBox1.Text &= "Private XML feed: " & formEditCal.PrivateXMLFeed() & vbCrLf
             End If

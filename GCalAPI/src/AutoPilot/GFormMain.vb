@@ -50,9 +50,7 @@ Namespace AutoPilot
         ''' </summary>
         Private Function GetLabelForCalendar(ByVal calId As String) As _
           mshtml.HTMLLabelElement
-            Dim lExpr As String
-            lExpr = "checkbox-" & calId
-            Return wp.FindElementByTagAndAttribute("LABEL", "for", lExpr)
+            Return wp.FindElementByTagAndAttribute("LABEL", "for", "checkbox-" & calId)
         End Function
 
         ''' <summary>
@@ -181,7 +179,7 @@ Namespace AutoPilot
         ' A javascript: URL skips the page-load wait in Navigate, so only the document-ready wait
         ' runs here.
         wp.Navigate("javascript:_AlterCalendarColor('" & calId & _
-          "', " & CStr(value.ColorIndex) & ");", 0)
+          "', " & value.ColorIndex & ");", 0)
         ' It eventually works in Navigate.  Just needs time to 
         ' change the colors.
         ' For an event driven activity (like unloading or a button with

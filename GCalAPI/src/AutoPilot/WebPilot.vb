@@ -155,7 +155,7 @@ Namespace AutoPilot
     ''' Returns the first id, in argument order, found on a pass. Throws when no id is given.
     ''' </summary>
     Public Function WaitForElementExists(ByVal ParamArray id() As String) As mshtml.IHTMLElement
-      Dim el, lRet As mshtml.IHTMLElement
+      Dim el As mshtml.IHTMLElement
       Dim lTimer As Timeout
 
       If id.Length = 0 Then Throw New ArgumentException( _
@@ -180,16 +180,13 @@ Namespace AutoPilot
         For i As Integer = 0 To id.Length - 1
           ' When several ids exist, the earlier argument wins.
           el = Doc.getElementById(id(i))
-          If Not el Is Nothing Then
-            lRet = el
-            Exit Do
-          End If
+          If Not el Is Nothing Then Exit Do
         Next
         lTimer.Check()
         Utils.DoEvents(lTimer.MillisecondsLeft)
       Loop
 
-      Return lRet
+      Return el
 
     End Function
 
@@ -432,7 +429,7 @@ Namespace AutoPilot
 #Region "Divs"
 
     Public Function GetDiv(ByVal id As String) As mshtml.HTMLDivElement
-      Return CType(GetElement(id), mshtml.HTMLDivElement)
+      Return GetElement(id)
     End Function
 
 #End Region
