@@ -1,5 +1,3 @@
-Imports GCalAPI.AutoPilot.WebPilot
-
 Namespace AutoPilot
 Public Class GFormLogon
     Inherits GFormBase

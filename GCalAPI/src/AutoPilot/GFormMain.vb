@@ -1,5 +1,4 @@
 Imports System.Collections.Specialized
-Imports System.Web
 Namespace AutoPilot
   ''' <summary>
   ''' Drives the calendar page through wp. Every step either calls page script or reads the DOM,
